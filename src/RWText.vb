@@ -158,6 +158,7 @@ Public Class RWText
     '
     Public Sub New()
         MyBase.New()
+        InitializeComponent()
         ' The menu read here is replaced by the one InitClass builds.
         m_ContextMenu = Me.ContextMenuStrip
         Call InitClass() '初期化
@@ -172,6 +173,7 @@ Public Class RWText
         Serp1 = New ToolStripSeparator
         Serp2 = New ToolStripSeparator
         Me.ContextMenuStrip = m_ContextMenu
+        Me.ContextMenu = Nothing
         '
         m_ContextMenu.Items.Clear()
         m_ContextMenu.Items.Add(m_CONSTsCut)
@@ -281,7 +283,7 @@ Public Class RWText
                 If m_CustomMask <> "" Then
                     MyBase.Text = ""
                 Else
-                    MyBase.Text = Me.getInputString(MyBase.Text)
+                    MyBase.Text = Me.TrimText(MyBase.Text)
                 End If
                 '
                 m_PropValue.C02_Format = m_CustomMask
@@ -676,11 +678,13 @@ Public Class RWText
                         End If
                         DelCopyClipBoard()
                         e.Handled = True
+                        e.SuppressKeyPress = True
                         Exit Sub
                         '
                     ElseIf e.KeyCode = Keys.C Then
                         CopyClipBoard()
                         e.Handled = True
+                        e.SuppressKeyPress = True
                         Exit Sub
                         '
                     ElseIf e.KeyCode = Keys.V Then
@@ -700,6 +704,7 @@ Public Class RWText
                     ElseIf e.KeyCode = Keys.A Then
                         Me.SelectAll()
                         e.Handled = True
+                        e.SuppressKeyPress = True
                         Exit Sub
                         '
                     End If
@@ -1203,14 +1208,14 @@ Public Class RWText
                             Exit For
                         Else
                             strMaskText = strMaskText.Insert(intWorkCount, pasteText)
-                            intWorkCount += 1
+                            intWorkCount += pasteText.Length
                         End If
                     End If
                 Next
                 ' The shadowed Text setter runs the whole result through the mask and length
                 ' once more.
                 Me.Text = strMaskText
-                Me.SelectionStart = intStartCount + Count
+                Me.SelectionStart = intWorkCount
             End If
         Catch ex As Exception
             Throw ex
@@ -1329,7 +1334,7 @@ Public Class RWText
         Dim objDate As IDataObject
         Dim strText As String
         objDate = Windows.Forms.Clipboard.GetDataObject()
-        strText = CType(objDate.GetData(DataFormats.Text), String)
+        If objDate IsNot Nothing Then strText = CType(objDate.GetData(DataFormats.Text), String)
         ' コンテキストメニュー表示をしない
         Try
             ' ShowContextMenu defaults to False, so the menu is hidden unless enabled.
