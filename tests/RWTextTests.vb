@@ -76,7 +76,6 @@ Public Class RWTextTests
             CType(box, TextBox).Text = "abcdefg"
             Assert.Equal("abcde", box.Text)
             Assert.Equal({"abcde"}, raised)
-            box.LengthAsByte = True
             box.MaxLength = 4
             Assert.Equal("abcd", box.Text)
             box.MaxLength = 0
