@@ -115,7 +115,7 @@ Public Class RWTextTests
             Assert.Equal("123", Clipboard.GetText())
             box.Select(1, 1)
             Key(box, Keys.Control Or Keys.X, ChrW(24))
-            Assert.Equal("13", box.Text)
+            Assert.Equal({"13", "2"}, {box.Text, Clipboard.GetText()})
             Key(box, Keys.Escape, ChrW(27))
             Assert.Equal("13", box.Text)
             box.Format = "9"
