@@ -1,6 +1,6 @@
 Partial Class RWText
 
-    Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean) '異なるオーバーロードが提供されるためOverridable
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If Not mbDisposed Then
             'リソースの解放処理を行う
             If m_ContextMenu IsNot Nothing Then
@@ -14,6 +14,7 @@ Partial Class RWText
 
             Me.mbDisposed = True
         End If
+        MyBase.Dispose(disposing)
     End Sub
 
     Private Sub InitializeComponent()

@@ -1439,14 +1439,14 @@ Public Class RWText
                 'IMEがオフの時はオンにする(OpenStatus=True)
                 hRetValue = ImmSetOpenStatus(hIMC, 1)
                 If hRetValue = 0 Then
-                    Exit Sub
+                    Exit Try
                 End If
             End If
             '
             'IMEの状態に従いモードをセット
             hRetValue = ImmGetConversionStatus(hIMC, lngConversion, lngSentence)
             If hRetValue = 0 Then
-                Exit Sub
+                Exit Try
             End If
 
             ' Modes not listed keep the conversion mode just read from the IME. Off and

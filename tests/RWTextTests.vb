@@ -174,9 +174,11 @@ Public Class RWTextTests
     <Fact>
     Public Sub NoMenuOpensWithoutShowContextMenu()
         Dim box As New RWText
+        Dim menu As ContextMenuStrip = box.ContextMenuStrip
         Using ShowForm(box)
             Assert.False(RightClick(box))
         End Using
+        Assert.True(menu.IsDisposed)
     End Sub
 
     '
