@@ -21,7 +21,7 @@ Public Class RWText
     Protected Const strNumericMask As String = "9"         '数字
     Protected Const strAlfaMask As String = "A"         '英字大文字
     Protected Const strHalfAlfaMask As String = "a"         '英字小文字
-    Protected Const strHalfSizestrMaskMask As String = "H"         '半角文字（全角も含む）
+    Protected Const strHalfSizeMask As String = "H"         '半角文字（全角も含む）
     Protected Const strHalfSizeKatakanaMask As String = "K"         '半角カナ
     Protected Const strFullSizeMask As String = "Ｚ"        '全角
     ''' <summary>
@@ -71,7 +71,7 @@ Public Class RWText
     Private Const mnIME_CMODE_FULLSHAPE As Integer = &H8
     Private Const mnIME_CMODE_ROMAN As Integer = &H10
     Private Const mnIME_SMODE_NONE As Integer = &H0
-    Private Const mnIME_SMODE_PLAURALCLAUSE As Integer = &H1
+    Private Const mnIME_SMODE_PLURALCLAUSE As Integer = &H1
     Private Const mnIME_SMODE_SINGLECONVERT As Integer = &H2
     Private Const mnIME_SMODE_AUTOMATIC As Integer = &H4
     Private Const mnIME_SMODE_PHRASEPREDICT As Integer = &H8
@@ -116,26 +116,26 @@ Public Class RWText
     ''' <summary>
     ''' Also read by the "H" mask to allow pasted half-width characters while Ctrl is held.
     ''' </summary>
-    Private m_PasteString As Boolean = False
+    Private m_IsPasting As Boolean = False
     Protected WithEvents m_ContextMenu As ContextMenuStrip
     ''' <summary>
-    ''' The set of characters FomatCheck accepts in Format.
+    ''' The set of characters FormatCheck accepts in Format.
     ''' </summary>
-    Protected m_TextMaskArr() As String = {strNumSymbol, strNumericMask, strAlfaMask, strHalfAlfaMask, strHalfSizestrMaskMask, strHalfSizeKatakanaMask, strFullSizeMask}
+    Protected m_TextMaskArr() As String = {strNumSymbol, strNumericMask, strAlfaMask, strHalfAlfaMask, strHalfSizeMask, strHalfSizeKatakanaMask, strFullSizeMask}
 
     ''' <summary>
     ''' IME操作のAPI呼び出し定義
     ''' </summary>
     ''' <param name="hWnd"></param>
-    ''' <param name="hSenceWnd"></param>
+    ''' <param name="hIMC"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Declare Function ImmGetContext Lib "Imm32.dll" (ByVal hWnd As Integer) As Integer
-    Private Declare Function ImmReleaseContext Lib "Imm32.dll" (ByVal hWnd As Integer, ByVal hSenceWnd As Integer) As Integer
-    Private Declare Function ImmGetOpenStatus Lib "Imm32.dll" (ByVal hWnd As Integer) As Integer
-    Private Declare Function ImmSetOpenStatus Lib "Imm32.dll" (ByVal hWnd As Integer, ByVal b As Integer) As Integer
-    Private Declare Function ImmGetConversionStatus Lib "Imm32.dll" (ByVal hWnd As Integer, ByRef lpdw As Integer, ByRef lpdw2 As Integer) As Integer
-    Private Declare Function ImmSetConversionStatus Lib "Imm32.dll" (ByVal hWnd As Integer, ByVal dw1 As Integer, ByVal dw2 As Integer) As Integer
+    Private Declare Function ImmReleaseContext Lib "Imm32.dll" (ByVal hWnd As Integer, ByVal hIMC As Integer) As Integer
+    Private Declare Function ImmGetOpenStatus Lib "Imm32.dll" (ByVal hIMC As Integer) As Integer
+    Private Declare Function ImmSetOpenStatus Lib "Imm32.dll" (ByVal hIMC As Integer, ByVal fOpen As Integer) As Integer
+    Private Declare Function ImmGetConversionStatus Lib "Imm32.dll" (ByVal hIMC As Integer, ByRef lpConversion As Integer, ByRef lpSentence As Integer) As Integer
+    Private Declare Function ImmSetConversionStatus Lib "Imm32.dll" (ByVal hIMC As Integer, ByVal conversion As Integer, ByVal sentence As Integer) As Integer
     Private Declare Function ImmAssociateContext Lib "Imm32.dll" (ByVal hWnd As Integer, ByVal hIMC As Integer) As Integer
 
     Public Overloads Sub Dispose() '実装IDisposable
@@ -270,7 +270,7 @@ Public Class RWText
         End Get
         Set(ByVal strSetValue As String)
             Try
-                m_CustomMask = Me.FomatCheck(strSetValue)
+                m_CustomMask = Me.FormatCheck(strSetValue)
                 If Me.DesignMode Then
                     ' An invalid non-empty format is reported only in the designer. At run
                     ' time it silently becomes no mask.
@@ -426,11 +426,11 @@ Public Class RWText
         Get
             Return m_PropValue
         End Get
-        Set(ByVal xHashData As RWProperty)
+        Set(ByVal value As RWProperty)
             Try
                 ' Only a property object with DialogResult 1 is applied.
-                If Not xHashData Is Nothing AndAlso xHashData.DialogResult = 1 Then
-                    Call Me.setDialogProperty(xHashData)
+                If Not value Is Nothing AndAlso value.DialogResult = 1 Then
+                    Call Me.setDialogProperty(value)
                 End If
             Catch ex As Exception
             End Try
@@ -558,8 +558,8 @@ Public Class RWText
             cKeyChar = e.KeyChar
             ' Set by Ctrl+V or Escape in OnKeyDown, so the character KeyPress that follows
             ' those keys is swallowed. It is reset in Finally.
-            If m_PasteString Then
-                m_PasteString = False
+            If m_IsPasting Then
+                m_IsPasting = False
                 e.Handled = True
                 e.KeyChar = Chr(0)
                 Exit Sub
@@ -601,7 +601,7 @@ Public Class RWText
             End If
         Catch ex As Exception
         Finally
-            m_PasteString = False
+            m_IsPasting = False
         End Try
     End Sub
     '
@@ -695,7 +695,7 @@ Public Class RWText
                             Exit Sub
                         End If
                         'V キーを押している状態なので、キーは貼り付けにする
-                        m_PasteString = True
+                        m_IsPasting = True
                         ' Pasting goes through PasteClipBoard so that every pasted character
                         ' is masked and length-checked.
                         PasteClipBoard()
@@ -710,10 +710,10 @@ Public Class RWText
                     End If
                 End If
             End If
-            ' Escape is consumed, and m_PasteString makes the following KeyPress be dropped as
+            ' Escape is consumed, and m_IsPasting makes the following KeyPress be dropped as
             ' well.
             If e.KeyCode = Keys.Escape Then
-                m_PasteString = True
+                m_IsPasting = True
                 e.Handled = True
                 Exit Sub
             End If
@@ -796,13 +796,13 @@ Public Class RWText
     '
     ' フォーマットパターンチェック
     '
-    Private Function FomatCheck(ByVal strValue As String) As String
+    Private Function FormatCheck(ByVal strValue As String) As String
         ' Returns the value unchanged when every character is one of the mask characters,
         ' otherwise "". Nothing is returned as Nothing, which the Format getter turns into "".
         Dim blIsMaskError As Boolean = False
         Dim strKeyChar As String
         Dim strMaskChar As String = ""
-        FomatCheck = strValue
+        FormatCheck = strValue
         Try
             ' 設定得キーマスク文字列
             If strValue Is Nothing Then Exit Function
@@ -816,14 +816,14 @@ Public Class RWText
                     End If
                 Next
                 If blIsMaskError Then
-                    FomatCheck = ""
+                    FormatCheck = ""
                 End If
             Next
             '    
         Catch ex As Exception
             Throw ex
         End Try
-        Return FomatCheck
+        Return FormatCheck
     End Function
     '
     '文字列で最大文字数のチェック
@@ -1006,7 +1006,7 @@ Public Class RWText
                         End If
                         strPattern = "^[a-z]+$"
                         '
-                    Case strHalfSizestrMaskMask '半角文字
+                    Case strHalfSizeMask '半角文字
                         If isWideChar Then
                             If Me.getFormatStatus(strFullSizeMask) = False Then
                                 strInputChar = StrConv(strInputChar, VbStrConv.Narrow, 0)
@@ -1024,10 +1024,10 @@ Public Class RWText
                         Else
                             '単純に全角→半角入力を可とする
                             If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
-                                ' Ctrl is still held during a Ctrl+V paste, so m_PasteString
+                                ' Ctrl is still held during a Ctrl+V paste, so m_IsPasting
                                 ' is what lets pasted half-width characters through. Typed
                                 ' keys with Ctrl held are refused.
-                                If Me.m_PasteString Then
+                                If Me.m_IsPasting Then
                                     '貼り付け操作では、パスとする
                                     isNotMask = False
                                     outKeyChar = strInputChar
@@ -1170,15 +1170,15 @@ Public Class RWText
     ''' limit.
     ''' </summary>
     Protected Sub PasteClipBoard()
-        Dim objDate As IDataObject
+        Dim objData As IDataObject
         Dim strText As String
         Dim strMaskText As String
         Dim intWorkCount As Integer
         Dim intStartCount As Integer
         Dim Count As Integer
         Dim pasteText As String
-        objDate = Windows.Forms.Clipboard.GetDataObject()
-        strText = CType(objDate.GetData(DataFormats.Text), String)
+        objData = Windows.Forms.Clipboard.GetDataObject()
+        strText = CType(objData.GetData(DataFormats.Text), String)
         Try
             intStartCount = Me.SelectionStart
             intWorkCount = intStartCount
@@ -1331,10 +1331,10 @@ Public Class RWText
     ByVal e As System.ComponentModel.CancelEventArgs) _
     Handles m_ContextMenu.Opening
         Dim intCount As Integer
-        Dim objDate As IDataObject
+        Dim objData As IDataObject
         Dim strText As String
-        objDate = Windows.Forms.Clipboard.GetDataObject()
-        If objDate IsNot Nothing Then strText = CType(objDate.GetData(DataFormats.Text), String)
+        objData = Windows.Forms.Clipboard.GetDataObject()
+        If objData IsNot Nothing Then strText = CType(objData.GetData(DataFormats.Text), String)
         ' コンテキストメニュー表示をしない
         Try
             ' ShowContextMenu defaults to False, so the menu is hidden unless enabled.
