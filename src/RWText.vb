@@ -428,8 +428,8 @@ Public Class RWText
         End Get
         Set(ByVal value As RWProperty)
             Try
-                ' Only a property object with DialogResult 1 is applied.
-                If Not value Is Nothing AndAlso value.DialogResult = 1 Then
+                ' Only a property object whose DialogResult is OK is applied.
+                If Not value Is Nothing AndAlso value.DialogResult = RWProperty.geDialogResult.OK Then
                     Call Me.setDialogProperty(value)
                 End If
             Catch ex As Exception
@@ -587,7 +587,7 @@ Public Class RWText
 
                     ' With EnterNextControl off in a multiline box, CR or LF stays with the
                     ' native control, which inserts its own line break.
-                    If m_IsEnterNextControl = False And MyBase.Multiline = True And (Asc(cKeyChar) = 10 Or Asc(cKeyChar) = m_KEY_ENTER) Then
+                    If m_IsEnterNextControl = False And MyBase.Multiline = True And (Asc(cKeyChar) = m_KEY_CTL_ENTER Or Asc(cKeyChar) = m_KEY_ENTER) Then
                         e.KeyChar = CType(cKeyChar, Char)
                     Else
 
@@ -1343,22 +1343,22 @@ Public Class RWText
                 Exit Sub
             End If
             ' The loop also covers the separator at index 4.
-            For intCount = 0 To 5
+            For intCount = meMenu.meCut To meMenu.meAllSel
                 Me.m_ContextMenu.Items(intCount).Enabled = False
             Next
             ' Cut, Copy and Delete need a selection. Paste needs text on the clipboard, and
             ' Select All needs text that is not already fully selected.
             If MyBase.SelectionLength <> 0 Then
-                Me.m_ContextMenu.Items(0).Enabled = True
-                Me.m_ContextMenu.Items(1).Enabled = True
-                Me.m_ContextMenu.Items(3).Enabled = True
+                Me.m_ContextMenu.Items(meMenu.meCut).Enabled = True
+                Me.m_ContextMenu.Items(meMenu.meCopy).Enabled = True
+                Me.m_ContextMenu.Items(meMenu.meDel).Enabled = True
             End If
             '貼り付け
             If strText IsNot Nothing Then
-                Me.m_ContextMenu.Items(2).Enabled = True
+                Me.m_ContextMenu.Items(meMenu.mePaste).Enabled = True
             End If
             If MyBase.TextLength <> 0 And MyBase.SelectionLength <> MyBase.TextLength Then
-                Me.m_ContextMenu.Items(5).Enabled = True
+                Me.m_ContextMenu.Items(meMenu.meAllSel).Enabled = True
             End If
         Catch ex As Exception
         End Try
@@ -1513,9 +1513,9 @@ Public Class RWText
     Private Sub setDialogProperty(ByVal value As Galvito.Window.Forms.RWProperty)
         Try
             Me.m_PropValue = value
-            ' XPropValue applies an object only while DialogResult is 1, so marking it 2 makes
+            ' XPropValue applies an object only while DialogResult is OK, so marking it Cancel makes
             ' a repeated assignment do nothing.
-            Me.m_PropValue.DialogResult = 2
+            Me.m_PropValue.DialogResult = RWProperty.geDialogResult.Cancel
             ' Property setters are used so their side effects run. Format clears or refilters
             ' the text, and MaxLength trims it.
             If Me.m_PropValue.C02_Format <> Me.m_CustomMask Then
