@@ -169,9 +169,8 @@ Public Class RWText
         m_PropValue = New RWProperty(RWProperty.geCntlType.glText)
         '
         m_ContextMenu = New ContextMenuStrip
-        Dim Serp1, Serp2 As ToolStripSeparator
-        Serp1 = New ToolStripSeparator
-        Serp2 = New ToolStripSeparator
+        Dim Separator As ToolStripSeparator
+        Separator = New ToolStripSeparator
         Me.ContextMenuStrip = m_ContextMenu
         Me.ContextMenu = Nothing
         '
@@ -180,7 +179,7 @@ Public Class RWText
         m_ContextMenu.Items.Add(m_CONSTsCopy)
         m_ContextMenu.Items.Add(m_CONSTsPaste)
         m_ContextMenu.Items.Add(m_CONSTsDel)
-        m_ContextMenu.Items.AddRange(New ToolStripItem() {Serp2})
+        m_ContextMenu.Items.AddRange(New ToolStripItem() {Separator})
         m_ContextMenu.Items.Add(m_CONSTsAllSel)
         '
     End Sub
@@ -213,15 +212,13 @@ Public Class RWText
             Return Me.m_MaxLength
         End Get
         Set(ByVal valueLen As Integer)
-            Dim strText As String
             Me.m_MaxLength = valueLen
             ' The native limit is twice the logical one so that a byte-mode value of up to
             ' MaxLength bytes always fits in the native box. The real limit is enforced by
             ' TrimText and TextLengthCheck. Example: MaxLength 10 gives a native limit of 20.
             MyBase.MaxLength = valueLen * 2
             ' Existing text is re-cut to the new limit. This uses the current LengthAsByte.
-            strText = Me.TrimText(MyBase.Text)
-            MyBase.Text = strText
+            MyBase.Text = Me.TrimText(MyBase.Text)
             m_PropValue.C02_MaxLength = m_MaxLength
         End Set
     End Property
@@ -343,7 +340,7 @@ Public Class RWText
         Set(ByVal value As geImeConvertStatus)
             Try
                 Me.m_ImeStatus = value
-                m_PropValue.C02_IMEStatus = CType(m_ImeStatus, Integer)
+                m_PropValue.C02_IMEStatus = m_ImeStatus
             Catch ex As Exception
             End Try
         End Set
@@ -588,7 +585,7 @@ Public Class RWText
                     ' With EnterNextControl off in a multiline box, CR or LF stays with the
                     ' native control, which inserts its own line break.
                     If m_IsEnterNextControl = False And MyBase.Multiline = True And (Asc(cKeyChar) = m_KEY_CTL_ENTER Or Asc(cKeyChar) = m_KEY_ENTER) Then
-                        e.KeyChar = CType(cKeyChar, Char)
+                        e.KeyChar = cKeyChar
                     Else
 
                         ' All other accepted keys are inserted here, so the converted text is
@@ -806,7 +803,6 @@ Public Class RWText
         Try
             ' 設定得キーマスク文字列
             If strValue Is Nothing Then Exit Function
-            strMaskChar = strValue
             '入力マスク文字のみチェック。
             For Each strKeyChar In strValue
                 blIsMaskError = True
@@ -869,11 +865,9 @@ Public Class RWText
         Dim isNotMask As Boolean = False
         Dim regex As System.Text.RegularExpressions.Regex = Nothing
         Dim isWideChar As Boolean = False
-        Dim regexText As System.Text.RegularExpressions.Regex = Nothing
         Dim strPattern As String = ""
         Dim MaskChar As String
-        Dim strInputChar As String = CType(KeyChar, String)
-        Dim cText As Char
+        Dim strInputChar As String = KeyChar
         Dim cAscCode As Integer
         Dim strKeyChar As String
         Try
@@ -921,7 +915,6 @@ Public Class RWText
             If Me.getByteCount(strInputChar) = 2 Then
                 isWideChar = True
             End If
-            strKeyChar = CType(strInputChar, String)
             ''全角半角ひとまとめ
             '---------------------
             strKeyChar = StrConv(strInputChar, VbStrConv.Narrow, 0)
@@ -1013,7 +1006,7 @@ Public Class RWText
                                 ' A wide key is accepted under "H" only if narrowing makes it
                                 ' a single one-byte character.
                                 If Me.getByteCount(strInputChar) = 1 And _
-                                    strInputChar.ToString().Length = 1 Then
+                                    strInputChar.Length = 1 Then
                                     isNotMask = False
                                     outKeyChar = strInputChar
                                 End If
@@ -1052,7 +1045,6 @@ Public Class RWText
                                 strInputChar = StrConv(strInputChar, VbStrConv.Narrow, 0)
                             End If
                         End If
-                        strPattern = "^[ｱ-ﾞ]+$"
                         strPattern = "^[｡-ﾟ]+$"
                         '
                     Case strFullSizeMask 'ZENKAKU
@@ -1066,7 +1058,7 @@ Public Class RWText
                             If m_CustomMask = strFullSizeMask Then
                                 strInputChar = StrConv(strInputChar, VbStrConv.Wide, 0)
                                 If Me.getByteCount(strInputChar) = 2 And _
-                                    strInputChar.ToString().Length = 1 Then
+                                    strInputChar.Length = 1 Then
                                     isNotMask = False
                                     outKeyChar = strInputChar
                                 End If
@@ -1227,7 +1219,6 @@ Public Class RWText
     ''' first character that would exceed the limit.
     ''' </summary>
     Protected Function getInputString(ByVal strValue As String) As String
-        Dim InputChar As String
         Dim strInRetText As String = ""
         Dim strWorkText As String = ""
         getInputString = ""
@@ -1306,7 +1297,7 @@ Public Class RWText
                 If Me.m_MaxLength <> 0 AndAlso intLength > Me.m_MaxLength Then
                     Exit For
                 Else
-                    strKeyChar = CType(TrimText.Chars(intLoop), String)
+                    strKeyChar = TrimText.Chars(intLoop)
                 End If
                 strRetText = strRetText & strKeyChar
             Next
@@ -1368,7 +1359,6 @@ Public Class RWText
     ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) _
     Handles m_ContextMenu.ItemClicked
         Dim strText As String = ""
-        Dim intCount As Integer
         '
         Try
             ' Items are matched by caption, so the captions must stay unique.
@@ -1423,7 +1413,7 @@ Public Class RWText
             ' through IMM.
             MyBase.ImeMode = Me.ImeMode
             '
-            hWnd = CType(Me.Handle.ToInt32, Integer)
+            hWnd = Me.Handle.ToInt32
             hIMC = ImmGetContext(hWnd)
             '
             'IMEコンテキストが存在しない(ターミナルサービス対応)
