@@ -1,7 +1,7 @@
 Public Class RWTextTests
 
     '
-    ' 1. Masked typing
+    ' Masked typing
     '
     <Fact>
     Public Sub MaskConsumesRefusedKeysAndTakesTheRest()
@@ -32,7 +32,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 2. Spaces
+    ' Spaces
     '
     <Theory>
     <InlineData(True, "A b C")>
@@ -46,7 +46,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 3. Length limit
+    ' Length limit
     '
     <Fact>
     Public Sub TypingPastMaxLengthIsRefused()
@@ -85,7 +85,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 4. Text and Format set in code
+    ' Text and Format set in code
     '
     <Fact>
     Public Sub TextAndFormatSetInCodeGoThroughMaskAndLimit()
@@ -101,7 +101,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 5. Clipboard keys
+    ' Clipboard keys
     '
     <Fact>
     Public Sub ClipboardKeysCopyCutPasteAndSelectAll()
@@ -138,7 +138,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 6. Context menu
+    ' Context menu
     '
     Private Shared Function RightClick(ByVal box As RWText) As Boolean
         Dim pt As Point = box.PointToScreen(New Point(5, 5))
@@ -182,7 +182,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 7. Enter
+    ' Enter
     '
     <Fact>
     Public Sub EnterMovesTheFocusToTheNextControl()
@@ -212,7 +212,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 8. Read-only
+    ' Read-only
     '
     <Fact>
     Public Sub ReadOnlyBoxChangesNothing()
@@ -236,7 +236,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 9. Select on focus
+    ' Select on focus
     '
     <Fact>
     Public Sub EnteringAndTheFirstClickSelectAllOnlyWithHighlightText()
@@ -260,7 +260,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 10. IME on focus, read back through the same IME functions (stubs/libImm32.so here)
+    ' IME on focus, read back through the same IME functions (stubs/libImm32.so here)
     '
     Private Declare Function ImmGetContext Lib "Imm32.dll" (ByVal hWnd As Integer) As Integer
     Private Declare Function ImmGetOpenStatus Lib "Imm32.dll" (ByVal hIMC As Integer) As Integer
@@ -291,7 +291,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 11. Disabled colour
+    ' Disabled colour
     '
     <Fact>
     Public Sub WmEnableTurnsTheTextGrayAndBack()
@@ -308,7 +308,7 @@ Public Class RWTextTests
     End Sub
 
     '
-    ' 13. Settings mirror
+    ' Settings mirror
     '
     <Fact>
     Public Sub XPropValueMirrorsTheSettingsAsTheyAreSet()
